@@ -117,6 +117,18 @@ Public Class MainForm
 
 #Region " イベント "
 
+	''' <summary>
+	''' Mono runs no shortcut key of a ContextMenuStrip, so F5 on the list is handed to
+	''' mnuRefreshList here, as Windows does.
+	''' </summary>
+	Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+		If keyData = mnuRefreshList.ShortcutKeys AndAlso lvwPorts.Focused Then
+			mnuRefreshList.PerformClick()
+			Return True
+		End If
+		Return MyBase.ProcessCmdKey(msg, keyData)
+	End Function
+
 	Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles cmdClose.Click
 		Me.Close()
 	End Sub
