@@ -11,10 +11,10 @@ Public Class PortInfo
 
 #Region "Port setup class GUIDs"
 
-    Private Shared guidPorts As Guid
-    Private Shared guidModem As Guid
-    Private Shared guidMultifunction As Guid
-    Private Shared guidMultiportSerial As Guid
+    Private Shared guidPorts As New Guid("4D36E978-E325-11CE-BFC1-08002BE10318")
+    Private Shared guidModem As New Guid("4D36E96D-E325-11CE-BFC1-08002BE10318")
+    Private Shared guidMultifunction As New Guid("4D36E971-E325-11CE-BFC1-08002BE10318")
+    Private Shared guidMultiportSerial As New Guid("50906CB8-BA12-11D1-BF5D-0000F805F530")
 
 #End Region
 

@@ -97,7 +97,7 @@ Friend Class SetupAPI
     <DllImport("setupapi.dll", EntryPoint:="SetupDiGetClassDevsW", ExactSpelling:= True, SetLastError:=True, CharSet:=CharSet.Ansi)> _
     Private Shared Function _SetupDiGetClassDevs( _
         ByRef ClassGuid As System.Guid, _
-        <MarshalAs(UnmanagedType.VBByRefStr)> ByRef Enumerator As String, _
+        ByVal Enumerator As String, _
         ByVal hwndParent As UInteger, _
         ByVal Flags As UInteger) As UInteger
     End Function
@@ -161,8 +161,7 @@ Friend Class SetupAPI
     End Function
 
     ''' <summary>
-    ''' Enumerator is passed ByVal here, so the ByRef native marshalling never changes the caller's
-    ''' string. Nothing applies no enumerator filter.
+    ''' Enumerator is passed as it is. Nothing passes NULL, which applies no enumerator filter.
     ''' </summary>
     Public Shared Function SetupDiGetClassDevs( _
         ByVal ClassGuid As System.Guid, _
