@@ -100,7 +100,7 @@ Public Class PortInfo
                     ' Devices without a hardware registry key are skipped entirely and never
                     ' appear in the list.
                     If Not regHandle = &HFFFFFFFFUI Then
-                        reg = RegistryKey.FromHandle(New SafeRegistryHandle(New IntPtr(CLng(regHandle)), False))
+                        reg = RegistryKey.FromHandle(New SafeRegistryHandle(New IntPtr(CLng(regHandle)), True))
                         ' If the key has no PortName value, this is Nothing, which CompareTo and
                         ' Equals treat the same as an empty name.
                         strPortName = CStr(reg.GetValue("PortName"))

@@ -1,6 +1,7 @@
 /* Stand-in for Windows' setupapi.dll and devmgr.dll, which can't be had here: gcc builds this file
- * into libsetupapi.so and libdevmgr.so, the names Mono finds for those DLLs. It holds only the
- * functions the program calls, and RegQueryValueExW/RegCloseKey for stubs/RegistryKey.vb.
+ * into libsetupapi.so, libdevmgr.so and libadvapi32.so, the names Mono finds for those DLLs. It holds
+ * only the functions the program calls, RegQueryValueExW for stubs/RegistryKey.vb and RegCloseKey for
+ * Mono's SafeRegistryHandle.
  * The devices are read from the UTF-8 text file that the environment variable SETUPAPI_DEVICES
  * names, one device a line, tab-separated: setup class GUID ({4D36E978-...}), present (1 or 0),
  * PortName, maker, description, friendly name, device instance ID. A device whose PortName is
