@@ -197,8 +197,8 @@ Public Class PortInfo
             Next
         End If
 
-        ' Uses CompareTo. List.Sort is not stable, so entries that compare equal, such as a COM
-        ' port and an LPT port, may end up in any order.
+        ' Uses CompareTo. List.Sort is not stable, so entries that compare equal, such as two ports
+        ' of the same name, may end up in any order.
         portlist.Sort()
 
         Return portlist
@@ -219,8 +219,8 @@ Public Class PortInfo
                 Dim n2 = CInt(pi2.PortName.Substring(3))
                 Return n1 - n2
             End If
-            ' Names with different prefixes, or other names, rank as equal.
-            Return 0
+            ' Names with different prefixes, or other names, sort by ordinal string comparison.
+            Return String.CompareOrdinal(pi1.PortName, pi2.PortName)
         ElseIf pi1.PortName <> "" Then
             Return 1
         ElseIf pi2.PortName <> "" Then

@@ -11,8 +11,8 @@ Public Class RuleTests
 
         Assert.True(port("COM2").CompareTo(port("COM10")) < 0)
         Assert.True(port("LPT3").CompareTo(port("LPT1")) > 0)
-        Assert.Equal(0, port("COM2").CompareTo(port("LPT1")))
-        Assert.Equal(0, port("X9").CompareTo(port("COM2")))
+        Assert.True(port("COM2").CompareTo(port("LPT1")) < 0)
+        Assert.True(port("X9").CompareTo(port("COM2")) > 0)
 
         port("X9").PortName = Nothing
         Assert.True(port("X9").CompareTo(port("COM2")) < 0)
