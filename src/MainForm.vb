@@ -106,9 +106,9 @@ Public Class MainForm
 		'ポートが選択されている場合
 		For Each lvi As ListViewItem In lvwPorts.SelectedItems
 			' lvwPorts has MultiSelect set to False, so this loop runs at most once.
-			DeviceProperties_RunDLL(CType(Me.Handle, IntPtr), _
-																		0, "/DeviceID """ & lvi.Tag.DeviceInstanceId & """", _
-																		10 _
+			DeviceProperties_RunDLL(Me.Handle, _
+																		IntPtr.Zero, "/DeviceID """ & lvi.Tag.DeviceInstanceId & """", _
+																		User32.SHOW_WINDOW.SW_SHOWDEFAULT _
 																	 )
 		Next
 	End Sub
