@@ -209,11 +209,10 @@ Friend Class SetupAPI
         Dim bPropertyBuffer(__MAX_BUFF_SIZE) As Byte
         Dim iPropertyBufferSize As Integer = __MAX_BUFF_SIZE
         Dim iRequiredSize As Integer = 0
-        Dim iResult As UInteger
         Dim iPropertyRegDataType As UInteger = 0
 
-        iResult = _SetupDiGetDeviceRegistryProperty(DeviceInfoSet, DeviceInfoData, _Property, iPropertyRegDataType, _
-                                                    bPropertyBuffer, iPropertyBufferSize, iRequiredSize)
+        _SetupDiGetDeviceRegistryProperty(DeviceInfoSet, DeviceInfoData, _Property, iPropertyRegDataType, _
+                                          bPropertyBuffer, iPropertyBufferSize, iRequiredSize)
 
         ' Multi-string properties come back as their first string only, because decoding stops at
         ' the first NUL.
@@ -230,11 +229,9 @@ Friend Class SetupAPI
         Dim bInstanceIdBuffer(__MAX_BUFF_SIZE) As Byte
         Dim iInstanceIdBufferSize As Integer = __MAX_BUFF_SIZE
         Dim iRequiredSize As Integer = 0
-        Dim iResult As UInteger
-        Dim iUnused As UInteger = 0
 
-        iResult = _SetupDiGetDeviceInstanceId(DeviceInfoSet, DeviceInfoData, bInstanceIdBuffer, _
-                                              iInstanceIdBufferSize, iRequiredSize)
+        _SetupDiGetDeviceInstanceId(DeviceInfoSet, DeviceInfoData, bInstanceIdBuffer, _
+                                    iInstanceIdBufferSize, iRequiredSize)
 
         Return StripString(bInstanceIdBuffer)
     End Function
