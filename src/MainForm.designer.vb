@@ -25,7 +25,7 @@ Partial Class MainForm
 		Me.components = New System.ComponentModel.Container()
 		Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(MainForm))
 		Me.lvwPorts = New System.Windows.Forms.ListView()
-		Me.colPortType = New System.Windows.Forms.ColumnHeader()
+		Me.colPortName = New System.Windows.Forms.ColumnHeader()
 		Me.colMfg = New System.Windows.Forms.ColumnHeader()
 		Me.colDescription = New System.Windows.Forms.ColumnHeader()
 		Me.colDeviceID = New System.Windows.Forms.ColumnHeader()
@@ -52,7 +52,7 @@ Partial Class MainForm
 		Me.lvwPorts.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-		Me.lvwPorts.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.colPortType, Me.colMfg, Me.colDescription, Me.colDeviceID})
+		Me.lvwPorts.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.colPortName, Me.colMfg, Me.colDescription, Me.colDeviceID})
 		Me.lvwPorts.ContextMenuStrip = Me.mnuPortListView
 		Me.lvwPorts.FullRowSelect = True
 		Me.lvwPorts.HideSelection = False
@@ -66,9 +66,9 @@ Partial Class MainForm
 		Me.lvwPorts.UseCompatibleStateImageBehavior = False
 		Me.lvwPorts.View = System.Windows.Forms.View.Details
 		'
-		'colPortType
+		'colPortName
 		'
-		Me.colPortType.Text = "ポート名"
+		Me.colPortName.Text = "ポート名"
 		'
 		'colMfg
 		'
@@ -222,7 +222,7 @@ Partial Class MainForm
 
 	End Sub
 	Friend WithEvents lvwPorts As System.Windows.Forms.ListView
-	Friend WithEvents colPortType As System.Windows.Forms.ColumnHeader
+	Friend WithEvents colPortName As System.Windows.Forms.ColumnHeader
 	Friend WithEvents colMfg As System.Windows.Forms.ColumnHeader
 	Friend WithEvents colDescription As System.Windows.Forms.ColumnHeader
 	Friend WithEvents colDeviceID As System.Windows.Forms.ColumnHeader
