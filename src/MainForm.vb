@@ -157,7 +157,7 @@ Public Class MainForm
 		UpdateList()
 	End Sub
 
-	Private Sub cmdUpdateList_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles cmdRefresh.Click
+	Private Sub cmdRefresh_Click(ByVal sender As System.Object, ByVal e As EventArgs) Handles cmdRefresh.Click
 		UpdateList()
 	End Sub
 
