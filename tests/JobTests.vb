@@ -1,7 +1,7 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' One test a job of ../shared/JOBS.md, through MainForm as the program starts it.
+''' One test for each thing the program does (see the README), through MainForm as the program starts it.
 ''' </summary>
 Public Class JobTests
     Implements IDisposable

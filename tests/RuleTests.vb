@@ -1,5 +1,5 @@
 ''' <summary>
-''' The rules and error paths that the jobs rest on.
+''' The rules and error paths that the program's work in JobTests rests on.
 ''' </summary>
 Public Class RuleTests
 
